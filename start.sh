@@ -7,7 +7,7 @@ cd "$(dirname "$0")"
 pkill -f fastcgi-mono-server4 || true
 nginx -c /tmp/backend-nginx.conf -s stop 2>/dev/null || true
 if [ "$1" = stop ]; then service mariadb stop; exit; fi
-if ! command -v fastcgi-mono-server4 mcs nginx mariadb >/dev/null; then
+if ! (command -v fastcgi-mono-server4 && command -v mcs && command -v nginx && command -v mariadbd) >/dev/null; then
   apt-get update && DEBIAN_FRONTEND=noninteractive apt-get install -y mono-fastcgi-server4 mono-devel nginx-light mariadb-server
 fi
 service mariadb start </dev/null >/tmp/backend-mariadb.log 2>&1
