@@ -57,7 +57,7 @@ Public Class LinkOtherSystem_LinkBuzzeBeeComputerSetting
     Protected Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         'apply localization
 
-        If ((User.Identity.IsAuthenticated <= 0 And Session("LinkToBuzzeBeeSetting")) Or System.Configuration.ConfigurationManager.AppSettings("ForTestData") = "1") Then
+        If ((User.Identity.IsAuthenticated And Session("LinkToBuzzeBeeSetting")) Or System.Configuration.ConfigurationManager.AppSettings("ForTestData") = "1") Then
             Try
 
                 objCnn = dbUtil.EstablishConnection()
