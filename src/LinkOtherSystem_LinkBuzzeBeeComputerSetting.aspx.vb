@@ -77,7 +77,8 @@ Public Class LinkOtherSystem_LinkBuzzeBeeComputerSetting
 
 
             Catch ex As Exception
-
+                dvErrorMsg.InnerHtml = System.Web.HttpUtility.HtmlEncode(ex.ToString)
+                cmdSubmit.Enabled = False
             End Try
         End If
 

@@ -48,6 +48,19 @@ Public Class PageTests
     End Sub
 
     <Fact>
+    Public Sub OpenShowsWhyItCouldNotLoadAndOffersNoSave()
+        Dim file = IO.Path.Combine(AppContext.BaseDirectory, "../../../../src/Language09.xml")
+        IO.File.Move(file, file & ".off")
+        Try
+            Dim html = Open()
+            Assert.Matches("<div id=""dvErrorMsg"">[^<]*Language09.xml", html)
+            Assert.Contains("disabled=""disabled"" id=""cmdSubmit""", html)
+        Finally
+            IO.File.Move(file & ".off", file)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub PickingAShopNarrowsTheTable()
         Assert.Equal({"3", "4"}, Terminals(PickShop("2")).Keys)
         Assert.Contains("disabled=""disabled"" id=""cmdSubmit""", PickShop("3"))
