@@ -104,6 +104,7 @@ Public Class LinkOtherSystem_LinkBuzzeBeeComputerSetting
         End If
         'set text follow language file
         strRecordFilter = "lang" & Session("LangID").ToString
+        strLangColumnName = strRecordFilter
 
         dtLangData = GetLanguageDataTable(strRootPath, strXMLFileName, strRefNo, 1)
 
