@@ -62,7 +62,7 @@ Public Class LinkOtherSystem_LinkBuzzeBeeComputerSetting
 
                 objCnn = dbUtil.EstablishConnection()
 
-                SetLangaugeDataTable()
+                SetLanguageDataTable()
 
                 If Me.Page.IsPostBack = False Then
                     'set Label Text depend on current language
@@ -89,7 +89,7 @@ Public Class LinkOtherSystem_LinkBuzzeBeeComputerSetting
     End Sub
 
 
-    Private Sub SetLangaugeDataTable()
+    Private Sub SetLanguageDataTable()
         Dim strRecordFilter As String
         Dim strRefNo As Integer
 
