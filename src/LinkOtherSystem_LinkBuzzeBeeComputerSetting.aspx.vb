@@ -91,12 +91,12 @@ Public Class LinkOtherSystem_LinkBuzzeBeeComputerSetting
 
     Private Sub SetLanguageDataTable()
         Dim strRecordFilter As String
-        Dim strRefNo As Integer
+        Dim intRefNo As Integer
 
         Dim strRootPath As String = Request.PhysicalApplicationPath
 
         Dim strXMLFileName As String = "Language09.xml"
-        strRefNo = 9007
+        intRefNo = 9007
 
         'set language 
         If Session("LangID") Is Nothing Then
@@ -106,7 +106,7 @@ Public Class LinkOtherSystem_LinkBuzzeBeeComputerSetting
         strRecordFilter = "lang" & Session("LangID").ToString
         strLangColumnName = strRecordFilter
 
-        dtLangData = GetLanguageDataTable(strRootPath, strXMLFileName, strRefNo, 1)
+        dtLangData = GetLanguageDataTable(strRootPath, strXMLFileName, intRefNo, 1)
 
     End Sub
 
