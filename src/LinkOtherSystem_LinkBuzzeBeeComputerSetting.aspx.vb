@@ -90,7 +90,6 @@ Public Class LinkOtherSystem_LinkBuzzeBeeComputerSetting
 
 
     Private Sub SetLanguageDataTable()
-        Dim strRecordFilter As String
         Dim intRefNo As Integer
 
         Dim strRootPath As String = Request.PhysicalApplicationPath
@@ -103,8 +102,7 @@ Public Class LinkOtherSystem_LinkBuzzeBeeComputerSetting
             Session("LangID") = 1
         End If
         'set text follow language file
-        strRecordFilter = "lang" & Session("LangID").ToString
-        strLangColumnName = strRecordFilter
+        strLangColumnName = "lang" & Session("LangID").ToString
 
         dtLangData = GetLanguageDataTable(strRootPath, strXMLFileName, intRefNo, 1)
 
