@@ -19,7 +19,7 @@ Namespace BackOfficeSettingSQL
 
         Public Sub UpdateBuzzeBeeComputerConfig(ByVal dbUtil As CDBUtil, ByVal objCnn As MySqlConnection, ByVal objTrans As MySqlTransaction,
                                                 ByVal computerID As Integer, ByVal terminalID As String, ByVal staffID As Integer, ByVal strFDate As String)
-            dbUtil.sqlExecute("INSERT INTO BuzzeBeeComputerConfig (ComputerID, BuzzeBee_TerminalID, UpdateStaffID, UpdateDate) VALUES (@p0, @p1, @p2, @p3) " &
+            dbUtil.SqlExecute("INSERT INTO BuzzeBeeComputerConfig (ComputerID, BuzzeBee_TerminalID, UpdateStaffID, UpdateDate) VALUES (@p0, @p1, @p2, @p3) " &
                 "ON DUPLICATE KEY UPDATE BuzzeBee_TerminalID = @p1, UpdateStaffID = @p2, UpdateDate = @p3", objCnn, objTrans, computerID, terminalID, staffID, strFDate)
         End Sub
 

@@ -19,7 +19,7 @@ Namespace POSMySQL.POSControl
             Return dt
         End Function
 
-        Public Sub sqlExecute(ByVal strSQL As String, ByVal objCnn As MySqlConnection, ByVal objTrans As MySqlTransaction, ByVal ParamArray values() As Object)
+        Public Sub SqlExecute(ByVal strSQL As String, ByVal objCnn As MySqlConnection, ByVal objTrans As MySqlTransaction, ByVal ParamArray values() As Object)
             MakeCommand(strSQL, objCnn, objTrans, values).ExecuteNonQuery()
         End Sub
 
